@@ -136,7 +136,7 @@ namespace DbmlsyncCOM
 		[DispId(15)]
 		void EndDownload([In] int upsertRows, [In] int deleteRows);
 		[DispId(16)]
-		void EndSynchronization([In] int ExitCode, out bool restart);
+		void EndSynchronization([In] int ExitCode, ref bool restart);
 		[DispId(17)]
 		void UploadRow([In][MarshalAs(UnmanagedType.Interface)] IRowTransferData rowData);
 		[DispId(18)]
@@ -148,79 +148,60 @@ namespace DbmlsyncCOM
 	/// <summary>
 	/// Hidden from COM; these delegates exist only for the managed event add and remove methods.
 	/// </summary>
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_BeginDownloadEventHandler();
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_BeginLogScanEventHandler([In] bool rescanLog);
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_BeginSynchronizationEventHandler([In][MarshalAs(UnmanagedType.BStr)] string userName, [In][MarshalAs(UnmanagedType.BStr)] string pubNames);
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_BeginUploadEventHandler();
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_ConnectMobilinkEventHandler();
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_DisconnectMobilinkEventHandler();
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_DoneExecutionEventHandler();
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_DownloadRowEventHandler([In][MarshalAs(UnmanagedType.Interface)] IRowTransferData rowData);
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_EndDownloadEventHandler([In] int upsertRows, [In] int deleteRows);
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_EndLogScanEventHandler();
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_EndSynchronizationEventHandler([In] int ExitCode, out bool restart);
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_EndUploadEventHandler();
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_MessageEventHandler([In][ComAliasName("DbmlsyncCOM.MessageClass")] MessageClass msgClass, [In] int msgId, [In][MarshalAs(UnmanagedType.BStr)] string msg);
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_ProgressIndexEventHandler([In] int index, [In] int max);
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_ProgressMessageEventHandler([In][MarshalAs(UnmanagedType.BStr)] string msg);
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_SetTitleEventHandler([In][MarshalAs(UnmanagedType.BStr)] string title);
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_UploadAckEventHandler([In][ComAliasName("DbmlsyncCOM.UploadAckStatus")] UploadAckStatus status);
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_UploadRowEventHandler([In][MarshalAs(UnmanagedType.Interface)] IRowTransferData rowData);
 
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void _IDbmlsyncEvents_WaitingForUploadAckEventHandler();
 
@@ -271,6 +252,39 @@ namespace DbmlsyncCOM
 		}
 		
 	}
+
+	/// <summary>
+	/// The events of _IDbmlsyncEvents that are handled here; for a COM object they are added and
+	/// removed through _IDbmlsyncEvents_EventProvider.
+	/// </summary>
+	[ComEventInterface(typeof(_IDbmlsyncEvents), typeof(_IDbmlsyncEvents_EventProvider))]
+	[TypeLibType(TypeLibTypeFlags.FHidden)]
+	[ComVisible(false)]
+	public interface _IDbmlsyncEvents_Event
+	{
+		event _IDbmlsyncEvents_UploadRowEventHandler UploadRow;
+		event _IDbmlsyncEvents_MessageEventHandler Message;
+	}
+
+	/// <summary>
+	/// Coclass interface of DbmlsyncClass, the sync component without a window.
+	/// </summary>
+	public interface Dbmlsync : IDbmlsync, _IDbmlsyncEvents_Event
+	{
+	}
+
+	/// <summary>
+	/// Coclass interface of DbmlsyncGUIClass, the sync control; Path is the folder that holds the
+	/// sync client, and each flag must be on before Run for its events to be raised.
+	/// </summary>
+	public interface DbmlsyncGUI : IDbmlsync, _IDbmlsyncEvents_Event
+	{
+		string Path { get; set; }
+		bool UploadEventsEnabled { get; set; }
+		bool ErrorMessageEnabled { get; set; }
+		bool WarningMessageEnabled { get; set; }
+		bool InfoMessageEnabled { get; set; }
+	}
 	#endregion
 
 	#region CoClasses
@@ -297,6 +311,10 @@ namespace DbmlsyncCOM
 		[DispId(3)]
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		public virtual extern void Stop();
+
+		public virtual extern event _IDbmlsyncEvents_UploadRowEventHandler UploadRow;
+
+		public virtual extern event _IDbmlsyncEvents_MessageEventHandler Message;
 	}
 
 	[TypeLibType(TypeLibTypeFlags.FCanCreate)]
@@ -313,6 +331,20 @@ namespace DbmlsyncCOM
 		[DispId(3)]
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		public virtual extern void Stop();
+
+		public virtual extern event _IDbmlsyncEvents_UploadRowEventHandler UploadRow;
+
+		public virtual extern event _IDbmlsyncEvents_MessageEventHandler Message;
+
+		public virtual extern string Path { get; set; }
+
+		public virtual extern bool UploadEventsEnabled { get; set; }
+
+		public virtual extern bool ErrorMessageEnabled { get; set; }
+
+		public virtual extern bool WarningMessageEnabled { get; set; }
+
+		public virtual extern bool InfoMessageEnabled { get; set; }
 	}
 	#endregion
 }

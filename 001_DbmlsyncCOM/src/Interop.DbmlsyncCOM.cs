@@ -1,4 +1,7 @@
+using System;
+using System.Collections.Generic;
 using System.Runtime.InteropServices;
+using System.Runtime.InteropServices.ComTypes;
 
 namespace DbmlsyncCOM
 {
@@ -267,6 +270,65 @@ namespace DbmlsyncCOM
             m_ProgressMessageDelegate = null;
             m_SetTitleDelegate = null;
             m_MessageDelegate = null;
+        }
+    }
+
+    /// <summary>
+    /// Puts the _IDbmlsyncEvents connection point of a COM object behind _IDbmlsyncEvents_Event:
+    /// each handler added gets a sink of its own, advised on that connection point, and a handler
+    /// removed ends its sink's connection with the cookie kept in m_dwCookie.
+    /// </summary>
+    public sealed class _IDbmlsyncEvents_EventProvider : _IDbmlsyncEvents_Event
+    {
+        private readonly IConnectionPointContainer m_ConnectionPointContainer;
+
+        private IConnectionPoint m_ConnectionPoint;
+
+        private readonly List<_IDbmlsyncEvents_SinkHelper> m_aEventSinkHelpers = new List<_IDbmlsyncEvents_SinkHelper>();
+
+        public _IDbmlsyncEvents_EventProvider(object source)
+        {
+            m_ConnectionPointContainer = (IConnectionPointContainer)source;
+        }
+
+        private void Advise(_IDbmlsyncEvents_SinkHelper sink)
+        {
+            lock (m_aEventSinkHelpers)
+            {
+                if (m_ConnectionPoint == null)
+                {
+                    Guid iid = typeof(_IDbmlsyncEvents).GUID;
+                    m_ConnectionPointContainer.FindConnectionPoint(ref iid, out m_ConnectionPoint);
+                }
+                m_ConnectionPoint.Advise(sink, out sink.m_dwCookie);
+                m_aEventSinkHelpers.Add(sink);
+            }
+        }
+
+        private void Unadvise(Predicate<_IDbmlsyncEvents_SinkHelper> handles)
+        {
+            lock (m_aEventSinkHelpers)
+            {
+                int index = m_aEventSinkHelpers.FindIndex(handles);
+                if (index < 0)
+                {
+                    return;
+                }
+                m_ConnectionPoint.Unadvise(m_aEventSinkHelpers[index].m_dwCookie);
+                m_aEventSinkHelpers.RemoveAt(index);
+            }
+        }
+
+        public event _IDbmlsyncEvents_UploadRowEventHandler UploadRow
+        {
+            add { Advise(new _IDbmlsyncEvents_SinkHelper { m_UploadRowDelegate = value }); }
+            remove { Unadvise(sink => sink.m_UploadRowDelegate == value); }
+        }
+
+        public event _IDbmlsyncEvents_MessageEventHandler Message
+        {
+            add { Advise(new _IDbmlsyncEvents_SinkHelper { m_MessageDelegate = value }); }
+            remove { Unadvise(sink => sink.m_MessageDelegate == value); }
         }
     }
 }

@@ -386,11 +386,11 @@ namespace WindowsApplication1
 				// instead of being converted.
 				if (Information.VarType(e.rowData.get_ColumnValue(i)) != VariantType.Null)
 				{
-					ResultLBox.Items.Add("Column :" + StringType.FromInteger(i) + ": " + e.rowData.get_ColumnName(i) + ", " + StringType.FromObject(e.rowData.get_ColumnValue(i)));
+					ResultLBox.Items.Add("Column :" + StringType.FromInteger(i) + ": " + e.rowData[i] + ", " + StringType.FromObject(e.rowData.get_ColumnValue(i)));
 				}
 				else
 				{
-					ResultLBox.Items.Add("Column: " + StringType.FromInteger(i) + ": " + e.rowData.get_ColumnName(i) + ", " + "NULL");
+					ResultLBox.Items.Add("Column: " + StringType.FromInteger(i) + ": " + e.rowData[i] + ", " + "NULL");
 				}
 			}
 		}
@@ -441,13 +441,13 @@ namespace WindowsApplication1
 			DbmlsyncCOM.MessageClass _msgClass = (DbmlsyncCOM.MessageClass)(e.msgClass);
             switch (_msgClass)
             {
-                case DbmlsyncCOM.MessageClass.DBMLTRAN_ERROR:
+                case DbmlsyncCOM.MessageClass.MsgError:
                     Interaction.MsgBox("Error: " + e.msg, MsgBoxStyle.OkOnly, null);
                     break;
-                case DbmlsyncCOM.MessageClass.DBMLTRAN_WARNING:
+                case DbmlsyncCOM.MessageClass.MsgWarning:
                     Interaction.MsgBox("Warning: " + e.msg, MsgBoxStyle.OkOnly, null);
                     break;
-                case DbmlsyncCOM.MessageClass.DBMLTRAN_INFO:
+                case DbmlsyncCOM.MessageClass.MsgInfo:
                     // Only message 13948 is used; the last 4 characters of its text are listed as
                     // the build number, so for a message ending in "1234" the list shows "Build:
                     // 1234".

@@ -114,12 +114,12 @@ Public Class Form1
         ' print out the log message when needed
 
         Select Case e.msgClass
-            Case DbmlsyncCOM.MessageClass.Error
+            Case DbmlsyncCOM.MessageClass.MsgError
                 'Handle this fully
                 MsgBox("Error: " + e.msg)
-            Case DbmlsyncCOM.MessageClass.Warning
+            Case DbmlsyncCOM.MessageClass.MsgWarning
                 MsgBox("Warning: " + e.msg)
-            Case DbmlsyncCOM.MessageClass.InfoMsg
+            Case DbmlsyncCOM.MessageClass.MsgInfo
                 ' Only info messages with this id are listed. Their last four characters are shown
                 ' as the build, so a message ending in 4321 adds "Build: 4321".
                 If e.msgId = 13948 Then

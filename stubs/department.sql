@@ -1,0 +1,5 @@
+create table department (
+    dept_id integer primary key,
+    dept_name varchar(40),
+    dept_head_id integer
+);

@@ -79,16 +79,6 @@ namespace AxDbmlsyncCOM
         {
         }
 
-        protected override void Dispose(bool disposing)
-        {
-            if (disposing)
-            {
-                ocx.UploadRow -= RaiseOnUploadRow;
-                ocx.Message -= RaiseOnMessage;
-            }
-            base.Dispose(disposing);
-        }
-
         private void RaiseOnUploadRow(DbmlsyncCOM.IRowTransferData rowData)
         {
             if (UploadRow != null)

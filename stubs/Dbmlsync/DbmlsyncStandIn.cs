@@ -26,9 +26,13 @@ namespace DbmlsyncStandIn
 
         private readonly _IDbmlsyncEvents_EventProvider events;
 
+        /// <summary>
+        /// Without a window there are no flags to set: every event is raised.
+        /// </summary>
         public Dbmlsync()
         {
             events = new _IDbmlsyncEvents_EventProvider(this);
+            client.UploadEventsEnabled = client.ErrorMessageEnabled = client.WarningMessageEnabled = client.InfoMessageEnabled = true;
         }
 
         public event _IDbmlsyncEvents_UploadRowEventHandler UploadRow
@@ -67,7 +71,8 @@ namespace DbmlsyncStandIn
     }
 
     /// <summary>
-    /// The sync control's component: a list of its messages.
+    /// The sync control's component: a list of its messages. Each event is raised only while its
+    /// flag is on, and every flag starts off.
     /// </summary>
     [ProgId("DbmlsyncCOM.DbmlsyncGUI")]
     public class DbmlsyncGUI : ListBox, DbmlsyncCOM.DbmlsyncGUI, IConnectionPointContainer
@@ -159,13 +164,13 @@ namespace DbmlsyncStandIn
 
         public string Path;
 
-        public bool UploadEventsEnabled = true;
+        public bool UploadEventsEnabled;
 
-        public bool ErrorMessageEnabled = true;
+        public bool ErrorMessageEnabled;
 
-        public bool WarningMessageEnabled = true;
+        public bool WarningMessageEnabled;
 
-        public bool InfoMessageEnabled = true;
+        public bool InfoMessageEnabled;
 
         public Action<string> Log = text => { };
 

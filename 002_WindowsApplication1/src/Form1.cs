@@ -419,10 +419,15 @@ namespace WindowsApplication1
 			deptName.Value = TextBox1.Text;
 			aCommand.Parameters.Add(deptName);
 
-			// An exception from Open or ExecuteNonQuery skips Close, leaving the connection open.
 			aConnection.Open();
-			aCommand.ExecuteNonQuery();
-			aConnection.Close();
+			try
+			{
+				aCommand.ExecuteNonQuery();
+			}
+			finally
+			{
+				aConnection.Close();
+			}
 		}
 		private void CleanUp_Click (System.Object sender, System.EventArgs e)
 		{

@@ -87,10 +87,11 @@ Public Class Form1
 
         conn.Open()
 
-        w_cmd.ExecuteNonQuery()
-
-
-        conn.Close()
+        Try
+            w_cmd.ExecuteNonQuery()
+        Finally
+            conn.Close()
+        End Try
 
     End Sub
 

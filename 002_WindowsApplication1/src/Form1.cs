@@ -441,10 +441,7 @@ namespace WindowsApplication1
 		/// </summary>
 		private void dbmlsync1_Message1(object sender, AxDbmlsyncCOM._IDbmlsyncEvents_MessageEvent e)
 		{
-			// msgClass comes in as a plain number and is cast so it can be compared with the
-			// MessageClass values.
-			DbmlsyncCOM.MessageClass _msgClass = (DbmlsyncCOM.MessageClass)(e.msgClass);
-            switch (_msgClass)
+            switch (e.msgClass)
             {
                 case DbmlsyncCOM.MessageClass.MsgError:
                     Interaction.MsgBox("Error: " + e.msg, MsgBoxStyle.OkOnly, null);

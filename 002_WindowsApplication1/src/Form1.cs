@@ -111,13 +111,7 @@ namespace WindowsApplication1
             set
             {
                 // No events are handled for this control; the setter only stores the reference.
-                if (_TextBox1 != null)
-                {
-                }
                 _TextBox1 = value;
-                if (_TextBox1 != null)
-                {
-                }
             }
         }
         private Button _InsertBtn;
@@ -181,13 +175,7 @@ namespace WindowsApplication1
             [MethodImpl (MethodImplOptions.Synchronized)]
             set
             {
-                if (_ResultLBox != null)
-                {
-                }
                 _ResultLBox = value;
-                if (_ResultLBox != null)
-                {
-                }
             }
         }
         private Label _Results;
@@ -203,13 +191,7 @@ namespace WindowsApplication1
             [MethodImpl (MethodImplOptions.Synchronized)]
             set
             {
-                if (_Results != null)
-                {
-                }
                 _Results = value;
-                if (_Results != null)
-                {
-                }
             }
         }
 
